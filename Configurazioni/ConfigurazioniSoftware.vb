@@ -163,7 +163,7 @@ Public Class ConfigurazioniSoftware
 
         Friend Sub New(ByVal opzioni As Opzioni)
             Me.Opzioni = opzioni
-            Dim file As String = Path.Combine(Path.GetDirectoryName(GetType(Descrizioni).Assembly.Location), "Descrizioni.txt")
+            Dim file As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(Descrizioni).Assembly.CodeBase).LocalPath), "Descrizioni.txt")
             For Each riga As String In IO.File.ReadAllLines(file)
                 Dim parti() As String = riga.Split(ControlChars.Tab)
                 If parti.Length = 3 Then Testi(CInt(parti(0))) = {parti(1), parti(2)}

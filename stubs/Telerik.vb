@@ -27,6 +27,22 @@ Namespace Telerik.WinControls.UI
             End Set
         End Property
 
+        ''' <summary>
+        ''' A list bound before it is placed on its form is bound again once placed: under Mono it
+        ''' would otherwise stay empty.
+        ''' </summary>
+        Protected Overrides Sub OnParentChanged(e As EventArgs)
+            MyBase.OnParentChanged(e)
+            If DataSource Is Nothing OrElse Items.Count > 0 OrElse BindingContext Is Nothing Then Exit Sub
+            Dim origine As Object = DataSource
+            Dim visualizza As String = DisplayMember
+            Dim valore As String = ValueMember
+            DataSource = Nothing
+            DataSource = origine
+            DisplayMember = visualizza
+            ValueMember = valore
+        End Sub
+
     End Class
 
 End Namespace
