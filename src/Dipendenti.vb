@@ -585,8 +585,9 @@ Public Class Dipendenti
                             If e.KeyValue = 219 Then
                                 strRicerca = txtRicerca.Text & "'"
                             ElseIf ((e.KeyCode >= System.Windows.Forms.Keys.D0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.D9) OrElse (e.KeyCode >= System.Windows.Forms.Keys.NumPad0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.NumPad9)) Then
-                                ' For digit keys the character comes from the key value.
-                                strRicerca = txtRicerca.Text & ChrW(e.KeyValue)
+                                ' For digit keys the character comes from the key value, shifted
+                                ' down by 48 for the keypad: NumPad5 (101) gives "5" (53).
+                                strRicerca = txtRicerca.Text & ChrW(If(e.KeyCode >= System.Windows.Forms.Keys.NumPad0, e.KeyValue - 48, e.KeyValue))
                             Else
                                 ' Other keys take the first character of the key's name; for
                                 ' example, Keys.M gives "M".

@@ -55,12 +55,16 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         ''' <summary>
-        ''' Binds the grid; with holdFields only the columns already defined are shown.
+        ''' Binds the grid; with holdFields only the columns already defined are shown. The current
+        ''' row follows the position that other controls bound to the same list set.
         ''' </summary>
         Public Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
             AutoGenerateColumns = Not holdFields
             Me.DataMember = dataMember
             Me.DataSource = dataSource
+            If BindingContext Is Nothing Then Exit Sub
+            Dim gestore As CurrencyManager = CType(BindingContext(dataSource, dataMember), CurrencyManager)
+            AddHandler gestore.PositionChanged, Sub() Row = gestore.Position
         End Sub
 
         ''' <summary>The current row, as a position in the bound view.</summary>

@@ -43,6 +43,33 @@ Namespace Telerik.WinControls.UI
             ValueMember = valore
         End Sub
 
+        Private Gestore As CurrencyManager
+
+        Protected Overrides Sub OnDataSourceChanged(e As EventArgs)
+            MyBase.OnDataSourceChanged(e)
+            Osserva()
+        End Sub
+
+        Protected Overrides Sub OnBindingContextChanged(e As EventArgs)
+            MyBase.OnBindingContextChanged(e)
+            Osserva()
+        End Sub
+
+        Private Sub Osserva()
+            If DataManager Is Gestore Then Exit Sub
+            If Gestore IsNot Nothing Then RemoveHandler Gestore.ItemChanged, AddressOf Gestore_ItemChanged
+            Gestore = DataManager
+            If Gestore IsNot Nothing Then AddHandler Gestore.ItemChanged, AddressOf Gestore_ItemChanged
+        End Sub
+
+        ''' <summary>
+        ''' When the bound list is reloaded (sorted, filtered) the selection goes back to the list's
+        ''' current position instead of staying empty.
+        ''' </summary>
+        Private Sub Gestore_ItemChanged(sender As Object, e As ItemChangedEventArgs)
+            If e.Index = -1 AndAlso SelectedIndex = -1 AndAlso Gestore.Count > 0 Then SelectedIndex = Gestore.Position
+        End Sub
+
     End Class
 
 End Namespace

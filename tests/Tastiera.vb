@@ -24,9 +24,13 @@ Module Tastiera
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Presses a key; carattere is the character it types, if any.</summary>
+    ''' <summary>
+    ''' Presses a key; carattere is the character it types, if any (Backspace, Enter and Escape type
+    ''' their control characters, as in Windows).
+    ''' </summary>
     Sub Premi(ByVal finestra As Form, ByVal tasto As Keys, Optional ByVal carattere As Char = Nothing)
         Application.DoEvents()
+        If carattere = Nothing AndAlso (tasto = Keys.Back OrElse tasto = Keys.Enter OrElse tasto = Keys.Escape) Then carattere = ChrW(tasto)
         Dim destinatario As Control = If(ConFuoco(finestra), finestra)
         Invia(destinatario, &H100, tasto)
         If carattere <> Nothing AndAlso Not destinatario.IsDisposed Then Invia(destinatario, &H102, AscW(carattere))
