@@ -115,7 +115,8 @@ Public Class MovimentoConfigura
         End With
         Controls.Add(lblRicerca)
 
-        cmbRicerca.Visible = False
+        ' Placed off-screen rather than hidden, so that it can take the focus and the typed keys.
+        cmbRicerca.Location = New Point(-1000, -1000)
         Controls.Add(cmbRicerca)
 
         DefinizioneGrid()
