@@ -36,7 +36,10 @@ Namespace C1.Win.C1TrueDBGrid
         Private _MarqueeStyle As MarqueeEnum = MarqueeEnum.DottedCellBorder
         Private _FlatStyle As FlatModeEnum = FlatModeEnum.Standard
 
-        ''' <summary>Raised for each cell of a column whose display column has FetchStyle set.</summary>
+        ''' <summary>
+        ''' Raised for each cell of a column whose display column has FetchStyle set; the cell keeps
+        ''' the colours given also when its row is highlighted.
+        ''' </summary>
         Public Event FetchCellStyle As FetchCellStyleEventHandler
 
         ''' <summary>When True, a click on a column header sorts the bound DataView by that column.</summary>
@@ -148,6 +151,8 @@ Namespace C1.Win.C1TrueDBGrid
             Dim colonna As C1DataColumn = TryCast(Columns(e.ColumnIndex), C1DataColumn)
             If e.RowIndex >= 0 AndAlso colonna IsNot Nothing AndAlso colonna.FetchStyle Then
                 RaiseEvent FetchCellStyle(Me, New FetchCellStyleEventArgs(e.RowIndex, e.ColumnIndex, e.CellStyle))
+                e.CellStyle.SelectionBackColor = e.CellStyle.BackColor
+                e.CellStyle.SelectionForeColor = e.CellStyle.ForeColor
             End If
         End Sub
     End Class
