@@ -98,7 +98,7 @@ End Class
 Public Class MyToolBar
     Inherits ToolBar
 
-    Public ReadOnly ToolTip As New Label With {.AutoSize = False, .Width = 300, .TextAlign = ContentAlignment.MiddleRight}
+    Public ReadOnly ToolTip As New Label With {.AutoSize = False, .Width = 300, .TextAlign = ContentAlignment.MiddleLeft}
 
     Public Sub New()
         Appearance = ToolBarAppearance.Flat
@@ -132,7 +132,7 @@ Public Class MyBubbleBar
     Inherits DevComponents.DotNetBar.BubbleBar
 
     Public ReadOnly MenuBarTab As DevComponents.DotNetBar.BubbleBarTab
-    Public ReadOnly ToolTip As New Label With {.AutoSize = False, .Width = 300, .TextAlign = ContentAlignment.MiddleRight}
+    Public ReadOnly ToolTip As New Label With {.AutoSize = False, .Width = 300, .TextAlign = ContentAlignment.MiddleLeft}
 
     Public Sub New()
         MenuBarTab = New DevComponents.DotNetBar.BubbleBarTab(Me)
