@@ -24,6 +24,7 @@ Public Class MyLabel
         AutoSize = True
     End Sub
 
+    ''' <summary>The windows pass a number that changes nothing.</summary>
     Public Sub New(ByVal stile As Integer)
         Me.New()
     End Sub
@@ -39,6 +40,7 @@ Public Class MyComboBox
     Public Sub New()
     End Sub
 
+    ''' <summary>The windows pass a number that changes nothing.</summary>
     Public Sub New(ByVal stile As Integer)
         Me.New()
     End Sub
@@ -54,6 +56,7 @@ Public Class MyTextBox
     Public Sub New()
     End Sub
 
+    ''' <summary>The windows pass a number that changes nothing.</summary>
     Public Sub New(ByVal stile As Integer)
         Me.New()
     End Sub
@@ -69,6 +72,7 @@ Public Class MyButton
     Public Sub New()
     End Sub
 
+    ''' <summary>The windows pass a number that changes nothing.</summary>
     Public Sub New(ByVal stile As Integer)
         Me.New()
     End Sub
