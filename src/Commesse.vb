@@ -57,7 +57,7 @@ Public Class Commesse
     Private bRicerca As Boolean 'Nel campo ricerca ho readdizionato un carattere per cui devo rieffettuare la ricerca
 
     ''' <summary>
-    ''' WithEvents plus its Handles clauses. Load also wires several of the same events with
+    ''' WithEvents plus its Handles clauses. Load also wires its Click and GotFocus again with
     ''' AddHandler.
     ''' </summary>
     Private WithEvents gridRicerca As New Configurazioni.MyDataGrid 'Griglia di visualizzazione della ricerca
@@ -170,7 +170,6 @@ Public Class Commesse
     ''' </summary>
     Private Sub Dipendenti_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AddHandler cmbSort.SelectedIndexChanged, AddressOf cmbSort_SelectedIndexChanged
-        AddHandler gridRicerca.MouseDoubleClick, AddressOf gridRicerca_MouseDoubleClick
         AddHandler gridRicerca.Click, AddressOf gridRicerca_Click
         AddHandler gridRicerca.GotFocus, AddressOf gridRicerca_GotFocus
         AddHandler txtRicerca.GotFocus, AddressOf gridRicerca_GotFocus
@@ -747,6 +746,7 @@ Public Class Commesse
     ''' stays open and bSeleziona is not set.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        If Me.dvRicerca.Count = 0 Then Exit Sub
         Select Case CType(Me.cmbRicercaTipo.SelectedValue, Configurazioni.RicercaTipoEnum)
             Case Configurazioni.RicercaTipoEnum.PER_CODICE_DESCRIZIONE
                 Me.RowCommessa = dvRicerca.Item(oldRowSelected).Row

@@ -58,6 +58,20 @@ Module Aiuti
     End Sub
 
     ''' <summary>
+    ''' Double-clicks the middle of a row with the left button, as Windows sends it to the grid: down,
+    ''' up, double-click, up.
+    ''' </summary>
+    Sub DoppioClic(ByVal griglia As DataGridView, ByVal riga As Integer)
+        Dim cella As Rectangle = griglia.GetCellDisplayRectangle(0, riga, False)
+        Dim punto As New IntPtr((cella.Top + cella.Height \ 2) << 16 Or (cella.Left + cella.Width \ 2))
+        For Each messaggio As Integer In {&H201, &H202, &H203, &H202}
+            Dim argomenti() As Object = {Message.Create(griglia.Handle, messaggio, New IntPtr(If(messaggio = &H202, 0, 1)), punto)}
+            GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(griglia, argomenti)
+            Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Points the help viewer at a script that writes what it is given; returns the file it writes.
     ''' </summary>
     Function ViewerHelp() As String

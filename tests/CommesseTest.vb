@@ -33,6 +33,25 @@ Public Class CommesseTest
     End Sub
 
     <Fact>
+    Sub DoppioClicSceglieLaRigaSottoIlMouse()
+        Dim f = Finestra(Configurazione())
+        DoppioClic(Campo(Of DataGridView)(f, "gridRicerca"), 2)
+        Assert.True(f.bSeleziona)
+        Assert.Equal(104, f.RowCommessa("Codice"))
+    End Sub
+
+    <Fact>
+    Sub RicercaContenutaSenzaRigheOKLasciaAperto()
+        Dim f = Finestra(Configurazione(RicercaTipoEnum.PER_DESCRIZIONE))
+        Digita(f, "piscina")
+        Assert.Empty(Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
+        Campo(Of Button)(f, "btnOK").PerformClick()
+        Assert.True(f.Visible)
+        Campo(Of Button)(f, "btnAnnulla").PerformClick()
+        Assert.False(f.bSeleziona)
+    End Sub
+
+    <Fact>
     Sub DigitareSuCodiceNonCerca()
         Dim f = Finestra(Configurazione())
         Campo(Of ComboBox)(f, "cmbSort").SelectedValue = "Codice"
