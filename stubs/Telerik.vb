@@ -43,6 +43,14 @@ Namespace Telerik.WinControls.UI
             ValueMember = valore
         End Sub
 
+        ''' <summary>
+        ''' The typed text sits in an inner text box that is handed each key after the list has
+        ''' shown it to the window's key preview; the window does not see it a second time.
+        ''' </summary>
+        Protected Overrides Function ProcessKeyPreview(ByRef m As Message) As Boolean
+            Return False
+        End Function
+
         Private Gestore As CurrencyManager
 
         Protected Overrides Sub OnDataSourceChanged(e As EventArgs)

@@ -72,12 +72,13 @@ Module Aiuti
     End Sub
 
     ''' <summary>
-    ''' Points the help viewer at a script that writes what it is given; returns the file it writes.
+    ''' Points the help viewer at a script that writes a line of what it is given at each start;
+    ''' returns the file it writes.
     ''' </summary>
     Function ViewerHelp() As String
         Dim uscita As String = IO.Path.GetTempFileName()
         Dim script As String = uscita & ".sh"
-        IO.File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$@"" > " & uscita & vbLf)
+        IO.File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$@"" >> " & uscita & vbLf)
         Process.Start("chmod", "+x " & script).WaitForExit()
         IO.File.Delete(uscita)
         Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", script)

@@ -37,4 +37,15 @@ Public Class OrariTest
         f.Close()
     End Sub
 
+    <Fact>
+    Sub F1ApreLAiutoUnaVolta()
+        Dim file As String = ViewerHelp()
+        Dim f = Finestra()
+        Premi(f, Keys.F1)
+        Assert.EndsWith("::/Ricerca Orari", Letto(file))
+        Threading.Thread.Sleep(1000)
+        Assert.Single(IO.File.ReadAllLines(file))
+        f.Close()
+    End Sub
+
 End Class
