@@ -9,6 +9,8 @@ Partial Class Commesse
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The background image loaded from the options file is released with the form.
+            If disposing AndAlso Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
         Finally
             MyBase.Dispose(disposing)
         End Try

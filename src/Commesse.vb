@@ -567,7 +567,7 @@ Public Class Commesse
                 ' Pointing DisplayMember at the sort field lets FindString match typed text
                 ' against the same column the list is ordered by.
                 .DisplayMember = strSortingField
-                .SelectedIndex = 0
+                If .Items.Count > 0 Then .SelectedIndex = 0
                 gridRicerca.AllowColSelect = False
             End With
         End If
@@ -628,10 +628,10 @@ Public Class Commesse
                             If e.KeyValue = 219 Then
                                 Me.strRicerca = Me.txtRicerca.Text & "'"
                             ElseIf (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) OrElse (e.KeyCode >= Keys.NumPad0 AndAlso e.KeyCode <= Keys.NumPad9) Then
-                                ' Top-row digits use their KeyValue directly. Numpad digits are
-                                ' shifted down by 48: for example, NumPad5 has KeyValue 101, which
+                                ' Top-row digits use their key code directly. Numpad digits are
+                                ' shifted down by 48: for example, NumPad5 has key code 101, which
                                 ' becomes 53, the character "5".
-                                Me.strRicerca = Me.txtRicerca.Text & ChrW(If(e.KeyCode >= Keys.NumPad0, e.KeyValue - 48, e.KeyValue))
+                                Me.strRicerca = Me.txtRicerca.Text & ChrW(If(e.KeyCode >= Keys.NumPad0, e.KeyCode - 48, e.KeyCode))
                             Else
                                 ' Uses the first character of the key's name. For example, Keys.A
                                 ' gives "A", in upper case whatever the Shift state.
@@ -645,14 +645,15 @@ Public Class Commesse
     End Sub
 
     ''' <summary>
-    ''' Runs after txtRicerca_KeyDown has prepared strRicerca. It either jumps to the first row
-    ''' whose sort field starts with the text, or filters the view to rows containing it, depending
-    ''' on the search type.
+    ''' Runs after txtRicerca_KeyDown has prepared strRicerca; an accepted key puts the character
+    ''' it types at the end. It either jumps to the first row whose sort field starts with the
+    ''' text, or filters the view to rows containing it, depending on the search type.
     ''' </summary>
     Private Sub txtRicerca_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         If Not bAccettaChar Then
             e.Handled = True
         Else
+            Me.strRicerca = Me.txtRicerca.Text & e.KeyChar
             cmbRicerca.Focus()
         End If
         If bRicerca Then
@@ -665,15 +666,16 @@ Public Class Commesse
                         cmbRicerca.SelectedIndex = index
                     Else
                         ' When nothing matches, the selection goes back to the last valid row.
-                        ' That row is kept only if it is not -1.
-                        If Me.oldRowSelected <> -1 Then
+                        ' That row is kept only if it is not -1 and the list has rows.
+                        If Me.oldRowSelected <> -1 AndAlso Me.cmbRicerca.Items.Count > 0 Then
                             Me.cmbRicerca.SelectedIndex = Me.oldRowSelected
                         End If
                     End If
                 Case Configurazioni.RicercaTipoEnum.PER_DESCRIZIONE
-                    ' Filters on the sort field with a contains match, doubling any apostrophes.
-                    ' For example, O'B on Descrizione gives Descrizione LIKE '%O''B%'.
-                    Me.dvRicerca.RowFilter = Me.CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' Filters on the sort field with a contains match, bracketing wildcards and
+                    ' brackets and doubling any apostrophes. For example, O'B* on Descrizione gives
+                    ' Descrizione LIKE '%O''B[*]%'.
+                    Me.dvRicerca.RowFilter = Me.CampoRicerca.ToString & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
             End Select
         End If
     End Sub
@@ -683,7 +685,7 @@ Public Class Commesse
     ''' selection.
     ''' </summary>
     Private Sub cmbRicerca_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        cmbRicerca.SelectedIndex = Me.oldRowSelected
+        If cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = Me.oldRowSelected
         Me.txtRicerca_KeyDown(Me.txtRicerca, e)
     End Sub
 

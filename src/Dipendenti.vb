@@ -529,7 +529,7 @@ Public Class Dipendenti
                 txtRicerca.Text = String.Empty
                 With cmbRicerca
                     .DisplayMember = campo
-                    .SelectedIndex = 0
+                    If .Items.Count > 0 Then .SelectedIndex = 0
                 End With
                 gridRicerca.AllowColSelect = False
             End If
@@ -585,9 +585,9 @@ Public Class Dipendenti
                             If e.KeyValue = 219 Then
                                 strRicerca = txtRicerca.Text & "'"
                             ElseIf ((e.KeyCode >= System.Windows.Forms.Keys.D0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.D9) OrElse (e.KeyCode >= System.Windows.Forms.Keys.NumPad0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.NumPad9)) Then
-                                ' For digit keys the character comes from the key value, shifted
+                                ' For digit keys the character comes from the key code, shifted
                                 ' down by 48 for the keypad: NumPad5 (101) gives "5" (53).
-                                strRicerca = txtRicerca.Text & ChrW(If(e.KeyCode >= System.Windows.Forms.Keys.NumPad0, e.KeyValue - 48, e.KeyValue))
+                                strRicerca = txtRicerca.Text & ChrW(If(e.KeyCode >= System.Windows.Forms.Keys.NumPad0, e.KeyCode - 48, e.KeyCode))
                             Else
                                 ' Other keys take the first character of the key's name; for
                                 ' example, Keys.M gives "M".
@@ -602,14 +602,16 @@ Public Class Dipendenti
     End Sub
 
     ''' <summary>
-    ''' Completes what KeyDown started: it drops the character when bAccettaChar is False, then
-    ''' searches with strRicerca according to the current mode.
+    ''' Completes what KeyDown started: it drops the character when bAccettaChar is False, else
+    ''' puts the character typed at the end of strRicerca, then searches with strRicerca according
+    ''' to the current mode.
     ''' </summary>
     Private Sub txtRicerca_KeyPress(sender As Object, e As KeyPressEventArgs)
 
         If Not bAccettaChar Then
             e.Handled = True
         Else
+            strRicerca = txtRicerca.Text & e.KeyChar
             cmbRicerca.Focus()
         End If
 
@@ -625,16 +627,16 @@ Public Class Dipendenti
                     If nRow <> -1 Then
                         cmbRicerca.SelectedIndex = nRow
                     Else
-                        If oldRowSelected <> -1 Then
+                        If oldRowSelected <> -1 AndAlso cmbRicerca.Items.Count > 0 Then
                             cmbRicerca.SelectedIndex = oldRowSelected
                         End If
                     End If
 
                 Case RicercaTipoEnum.StringaContenuta
-                    ' Doubling apostrophes keeps the LIKE literal valid; for example, D'A gives
-                    ' Cognome LIKE '%D''A%'. The sort does not change, so ListChanged does not
-                    ' reset the text.
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & strRicerca.Replace("'", "''") & "%'"
+                    ' Bracketing wildcards and brackets and doubling apostrophes keeps the LIKE
+                    ' literal valid; for example, D'A% gives Cognome LIKE '%D''A[%]%'. The sort does
+                    ' not change, so ListChanged does not reset the text.
+                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
 
             End Select
 
@@ -668,7 +670,7 @@ Public Class Dipendenti
     Private Sub cmbRicerca_KeyDown(sender As Object, e As KeyEventArgs)
         ' Undoes any index change made by the combo's own key handling before passing the key to
         ' the text box logic.
-        cmbRicerca.SelectedIndex = oldRowSelected
+        If cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = oldRowSelected
         txtRicerca_KeyDown(txtRicerca, e)
     End Sub
 

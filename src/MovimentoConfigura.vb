@@ -330,13 +330,13 @@ Public Class MovimentoConfigura
     End Sub
 
     Private Sub txtRicerca_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txtRicerca.KeyDown
-        If e.KeyCode = Keys.Escape Then
+        If e.KeyCode = Keys.Escape OrElse e.KeyCode = Keys.Enter Then
             bAccettaChar = False
             Exit Sub
         End If
 
-        ' KeyDown sets bAccettaChar and bRicerca for the KeyPress that follows. Escape rejects the
-        ' character and leaves bRicerca as the previous key set it.
+        ' KeyDown sets bAccettaChar and bRicerca for the KeyPress that follows. Escape and Enter
+        ' reject the character and leave bRicerca as the previous key set it.
         bAccettaChar = True
         Select Case CampoRicerca.ToUpper
             Case "CODICE", "TELEFONO"
@@ -356,7 +356,7 @@ Public Class MovimentoConfigura
                         bRicerca = True
                         bAccettaChar = True
                         ' strRicerca is built ahead of KeyPress from the current text plus the
-                        ' pressed key.
+                        ' pressed key; KeyPress replaces it with the text as shown.
                         strRicerca = txtRicerca.Text & ChrW(e.KeyCode)
                 End Select
         End Select
@@ -368,8 +368,10 @@ Public Class MovimentoConfigura
         If Not bAccettaChar Then
             e.Handled = True
         Else
-            ' The text box never keeps focus, so accepted characters are appended by hand.
+            ' The text box never keeps focus, so accepted characters are appended by hand, and the
+            ' search runs on the text as shown.
             txtRicerca.Text &= e.KeyChar
+            strRicerca = txtRicerca.Text
         End If
 
         If bRicerca Then
@@ -377,7 +379,7 @@ Public Class MovimentoConfigura
             ' selected.
             intPos = cmbRicerca.FindString(strRicerca)
             If intPos = (-1) Then
-                If oldRowSelected <> -1 Then cmbRicerca.SelectedIndex = oldRowSelected
+                If oldRowSelected <> -1 AndAlso cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = oldRowSelected
             Else
                 cmbRicerca.SelectedIndex = intPos
             End If
@@ -385,8 +387,9 @@ Public Class MovimentoConfigura
     End Sub
 
     Private Sub cmbRicerca_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles cmbRicerca.KeyDown
-        ' Puts back the last confirmed row before the key goes through the search logic.
-        cmbRicerca.SelectedIndex = oldRowSelected
+        ' Puts back the last confirmed row, if the list has rows, before the key goes through the
+        ' search logic.
+        If cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = oldRowSelected
         txtRicerca_KeyDown(txtRicerca, e)
     End Sub
 
@@ -428,7 +431,9 @@ Public Class MovimentoConfigura
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The Codice of the chosen view row is used to look up the source row in dtMovimenti. The
-        ' caller gets the original row, not the display copy in which DataFine is text.
+        ' caller gets the original row, not the display copy in which DataFine is text. With no row
+        ' the form stays open.
+        If dvRicerca.Count = 0 Then Exit Sub
         Me.RowSpesa = dtMovimenti.Select(String.Format("Codice = {0}", dvRicerca(oldRowSelected)("Codice").ToString))(0)
         bSeleziona = True
         Me.Close()

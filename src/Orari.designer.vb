@@ -8,6 +8,8 @@ Partial Class Orari
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
+        ' The background image loaded from the options file is released with the form.
+        If disposing AndAlso Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 

@@ -442,7 +442,7 @@ Public Class Orari
             ' FindString now matches on the column the rows are ordered by. Selecting index 0
             ' moves the grid to the first row through SelectedIndexChanged.
             .DisplayMember = Sort
-            .SelectedIndex = 0
+            If .Items.Count > 0 Then .SelectedIndex = 0
         End With
         '
         gridRicerca.AllowColSelect = False
@@ -451,8 +451,8 @@ Public Class Orari
     Private Sub txtRicerca_KeyDown(
                         ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtRicerca.KeyDown
 
-        ' Escape blocks appending but leaves bRicerca as the previous key set it.
-        If e.KeyCode = System.Windows.Forms.Keys.Escape Then
+        ' Escape and Enter block appending but leave bRicerca as the previous key set it.
+        If e.KeyCode = System.Windows.Forms.Keys.Escape OrElse e.KeyCode = System.Windows.Forms.Keys.Enter Then
             bAccettaChar = False
             Exit Sub
         Else
@@ -480,8 +480,8 @@ Public Class Orari
             Case Else
                 bRicerca = True
                 bAccettaChar = True
-                ' The search string is built from the key code, so typing "a" yields "A".
-                ' ComboBox.FindString ignores case, so the match still works.
+                ' The search string is built from the key code, so typing "a" yields "A"; KeyPress
+                ' then replaces it with the text as shown. ComboBox.FindString ignores case.
                 strRicerca = txtRicerca.Text & ChrW(e.KeyCode)
         End Select
     End Sub
@@ -489,20 +489,22 @@ Public Class Orari
     Private Sub txtRicerca_KeyPress(
                         ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtRicerca.KeyPress
 
-        ' When the character is accepted, the handler appends it itself.
+        ' When the character is accepted, the handler appends it itself, and the search runs on the
+        ' text as shown.
         If bAccettaChar = False Then
             e.Handled = True
         Else
             txtRicerca.Text &= e.KeyChar
+            strRicerca = txtRicerca.Text
         End If
         '
         If bRicerca = False Then Exit Sub
         '
         Dim rowSelezionata As Integer = cmbRicerca.FindString(strRicerca)
         If rowSelezionata = -1 Then
-            ' With no match, the selection returns to the last valid row. If there is none, the
-            ' selection is left unchanged.
-            If oldRowSelected = -1 Then
+            ' With no match, the selection returns to the last valid row. If there is none, or the
+            ' list is empty, the selection is left unchanged.
+            If oldRowSelected = -1 OrElse cmbRicerca.Items.Count = 0 Then
                 Exit Sub
             Else
                 cmbRicerca.SelectedIndex = oldRowSelected
@@ -515,9 +517,9 @@ Public Class Orari
     Private Sub cmbRicerca_KeyDown(
                         ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbRicerca.KeyDown
 
-        ' Restores the last recorded row before the key is processed, then runs the textbox logic
-        ' with the same key data.
-        cmbRicerca.SelectedIndex = oldRowSelected
+        ' Restores the last recorded row, if the list has rows, before the key is processed, then
+        ' runs the textbox logic with the same key data.
+        If cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = oldRowSelected
 
         txtRicerca_KeyDown(txtRicerca, e)
     End Sub
@@ -573,7 +575,9 @@ Public Class Orari
                             ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         ' oldRowSelected is a position in the sorted view, so it is mapped through the view to the
-        ' underlying dtOrari row. For example, view position 2 may be table row 7.
+        ' underlying dtOrari row. For example, view position 2 may be table row 7. With no row the
+        ' form stays open.
+        If dvRicerca.Count = 0 Then Exit Sub
         RowOrario = dvRicerca.Item(oldRowSelected).Row
         bSeleziona = True
         Me.Close()

@@ -52,6 +52,28 @@ Public Class CommesseTest
     End Sub
 
     <Fact>
+    Sub RicercaContenutaCercaIlTestoDigitato()
+        Dim f = Finestra(Configurazione(RicercaTipoEnum.PER_DESCRIZIONE))
+        Digita(f, "to ")
+        Assert.Equal({"Impianto elettrico", "Impianto fotovoltaico", "Rifacimento tetto"}, Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
+        Premi(f, Keys.D8, "*"c)
+        Digita(f, "e")
+        Assert.Empty(Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Sub TabellaVuotaDigitareEInvioLascianoAperto()
+        Dim f = Apri(New Ricerca.Commesse With {.ConfigurazioniSoftware = Configurazione(), .dtRicerca = Tabella("Codice:Int32,Descrizione,Cliente")})
+        Campo(Of TextBox)(f, "txtRicerca").Focus()
+        Digita(f, "ab")
+        Premi(f, Keys.Enter)
+        Assert.True(f.Visible)
+        f.Close()
+        Assert.False(f.bSeleziona)
+    End Sub
+
+    <Fact>
     Sub DigitareSuCodiceNonCerca()
         Dim f = Finestra(Configurazione())
         Campo(Of ComboBox)(f, "cmbSort").SelectedValue = "Codice"

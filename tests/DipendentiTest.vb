@@ -79,6 +79,32 @@ Public Class DipendentiTest
     End Sub
 
     <Fact>
+    Sub SpazioEJollyCercanoIlTestoDigitato()
+        Dim cognomi As DataTable = Tabella("Codice:Int32,Cognome,Nome,Telefono,Squadra", {1, "Desideri", "Ugo", "01", ""}, {2, "De Luca", "Ada", "02", ""})
+        Dim f = Finestra(Configurazione(sort:="Cognome"), cognomi)
+        Digita(f, "de ")
+        Assert.Equal("De Luca", Griglia(f).CurrentRow.Cells(1).Value)
+        f.Close()
+        f = Finestra(Configurazione(RicercaTipoEnum.StringaContenuta, "Cognome"), cognomi)
+        Digita(f, "de ")
+        Assert.Equal({"De Luca"}, Colonna(Griglia(f), "Cognome"))
+        Premi(f, Keys.D5, "%"c)
+        Digita(f, "l")
+        Assert.Empty(Colonna(Griglia(f), "Cognome"))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Sub TabellaVuotaDigitareEInvioLascianoAperto()
+        Dim f = Finestra(Configurazione(), Tabella("Codice:Int32,Cognome,Nome,Telefono,Squadra"))
+        Digita(f, "ab")
+        Premi(f, Keys.Enter)
+        Assert.True(f.Visible)
+        f.Close()
+        Assert.False(f.bSeleziona)
+    End Sub
+
+    <Fact>
     Sub OrdinamentoScelto_SalvatoERiusato_ETipoSalvato()
         Dim f = Finestra(Configurazione())
         Campo(Of ComboBox)(f, "cmbSort").SelectedValue = "Nome"

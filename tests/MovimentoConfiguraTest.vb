@@ -45,11 +45,23 @@ Public Class MovimentoConfiguraTest
         ClicIntestazione(griglia, "Importo")
         Assert.Equal("Importo", Campo(Of Label)(f, "lblRicerca").Text)
         Assert.Equal({"Buoni pasto", "Carburante", "Trasferta"}, Colonna(griglia, "Descrizione"))
+        Premi(f, Keys.NumPad6, "6"c)
+        Assert.Equal("Carburante", griglia.CurrentRow.Cells(0).Value)
         ClicIntestazione(griglia, "Importo")
         Assert.Equal({"Trasferta", "Carburante", "Buoni pasto"}, Colonna(griglia, "Descrizione"))
         Digita(f, "6")
         Assert.Equal("Carburante", griglia.CurrentRow.Cells(0).Value)
         f.Close()
+    End Sub
+
+    <Fact>
+    Sub NessunMovimentoDelTipoDigitareEConfermaLascianoAperto()
+        Dim f = Finestra(2)
+        Digita(f, "a")
+        Campo(Of Button)(f, "btnOK").PerformClick()
+        Assert.True(f.Visible)
+        f.Close()
+        Assert.False(f.bSeleziona)
     End Sub
 
 End Class

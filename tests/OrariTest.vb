@@ -3,10 +3,10 @@
 ''' </summary>
 Public Class OrariTest
 
-    Private Shared Function Finestra() As Ricerca.Orari
+    Private Shared Function Finestra(Optional ByVal righe()() As Object = Nothing) As Ricerca.Orari
         Dim f = Apri(New Ricerca.Orari With {.ConfigurazioniSoftware = Configurazione(), .dtOrari = Tabella("Descrizione,ColoreVisualizza,ColoreSfondo:Int32,ColoreTesto:Int32",
-            {"Turno notte", "Notte", Color.Navy.ToArgb, Color.White.ToArgb}, {"Turno mattina", "Mattina", Color.Yellow.ToArgb, Color.Black.ToArgb},
-            {"Giornata intera", "Intera", Color.LightGreen.ToArgb, Color.Black.ToArgb})})
+            If(righe, New Object()() {New Object() {"Turno notte", "Notte", Color.Navy.ToArgb, Color.White.ToArgb}, New Object() {"Turno mattina", "Mattina", Color.Yellow.ToArgb, Color.Black.ToArgb},
+            New Object() {"Giornata intera", "Intera", Color.LightGreen.ToArgb, Color.Black.ToArgb}}))})
         Campo(Of TextBox)(f, "txtRicerca").Focus()
         Return f
     End Function
@@ -20,6 +20,25 @@ Public Class OrariTest
         Campo(Of Button)(f, "btnOK").PerformClick()
         Assert.True(f.bSeleziona)
         Assert.Equal("Notte", f.RowOrario("ColoreVisualizza"))
+    End Sub
+
+    <Fact>
+    Sub TastieraNumericaCercaLaCifra()
+        Dim f = Finestra(New Object()() {New Object() {"Turno 1", "Uno", 0, 0}, New Object() {"Turno 2", "Due", 0, 0}})
+        Digita(f, "turno ")
+        Premi(f, Keys.NumPad2, "2"c)
+        Campo(Of Button)(f, "btnOK").PerformClick()
+        Assert.Equal("Due", f.RowOrario("ColoreVisualizza"))
+    End Sub
+
+    <Fact>
+    Sub TabellaVuotaApreEConfermaLasciaAperto()
+        Dim f = Finestra(New Object()() {})
+        Digita(f, "a")
+        Campo(Of Button)(f, "btnOK").PerformClick()
+        Assert.True(f.Visible)
+        f.Close()
+        Assert.False(f.bSeleziona)
     End Sub
 
     <Fact>
