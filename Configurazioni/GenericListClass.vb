@@ -8,12 +8,9 @@ Public Class GenericListClass
 End Class
 
 ''' <summary>
-''' How typed text is searched: from the start of the sort column, or anywhere in it. Each value
-''' has two names, as the windows call it.
+''' How typed text is searched: from the start of the sort column, or anywhere in it.
 ''' </summary>
 Public Enum RicercaTipoEnum
     StringaIniziale = 0
-    PER_CODICE_DESCRIZIONE = 0
     StringaContenuta = 1
-    PER_DESCRIZIONE = 1
 End Enum

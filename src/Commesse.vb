@@ -659,7 +659,7 @@ Public Class Commesse
         If bRicerca Then
             'Dovrei andare a posizionarmi sulla stringa
             Select Case CType(Me.cmbRicercaTipo.SelectedValue, Configurazioni.RicercaTipoEnum)
-                Case Configurazioni.RicercaTipoEnum.PER_CODICE_DESCRIZIONE
+                Case Configurazioni.RicercaTipoEnum.StringaIniziale
                     'Controllo intervallo
                     Dim index As Integer = cmbRicerca.FindString(strRicerca)
                     If index <> -1 Then
@@ -671,7 +671,7 @@ Public Class Commesse
                             Me.cmbRicerca.SelectedIndex = Me.oldRowSelected
                         End If
                     End If
-                Case Configurazioni.RicercaTipoEnum.PER_DESCRIZIONE
+                Case Configurazioni.RicercaTipoEnum.StringaContenuta
                     ' Filters on the sort field with a contains match, bracketing wildcards and
                     ' brackets and doubling any apostrophes. For example, O'B* on Descrizione gives
                     ' Descrizione LIKE '%O''B[*]%'.
@@ -750,9 +750,9 @@ Public Class Commesse
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         If Me.dvRicerca.Count = 0 Then Exit Sub
         Select Case CType(Me.cmbRicercaTipo.SelectedValue, Configurazioni.RicercaTipoEnum)
-            Case Configurazioni.RicercaTipoEnum.PER_CODICE_DESCRIZIONE
+            Case Configurazioni.RicercaTipoEnum.StringaIniziale
                 Me.RowCommessa = dvRicerca.Item(oldRowSelected).Row
-            Case Configurazioni.RicercaTipoEnum.PER_DESCRIZIONE
+            Case Configurazioni.RicercaTipoEnum.StringaContenuta
                 Me.dvRicerca.RowFilter = "Codice = " & Me.gridRicerca_colCodice.Text
                 If Me.dvRicerca.Count = 0 Then Exit Sub
                 Me.RowCommessa = dvRicerca.Item(0).Row

@@ -24,7 +24,7 @@ Public Class CommesseTest
 
     <Fact>
     Sub RicercaContenutaRestituisceLaCommessaPerCodice()
-        Dim f = Finestra(Configurazione(RicercaTipoEnum.PER_DESCRIZIONE))
+        Dim f = Finestra(Configurazione(RicercaTipoEnum.StringaContenuta))
         Digita(f, "impianto")
         Assert.Equal({"Impianto elettrico", "Impianto fotovoltaico"}, Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
         Premi(f, Keys.Down)
@@ -42,7 +42,7 @@ Public Class CommesseTest
 
     <Fact>
     Sub RicercaContenutaSenzaRigheOKLasciaAperto()
-        Dim f = Finestra(Configurazione(RicercaTipoEnum.PER_DESCRIZIONE))
+        Dim f = Finestra(Configurazione(RicercaTipoEnum.StringaContenuta))
         Digita(f, "piscina")
         Assert.Empty(Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
         Campo(Of Button)(f, "btnOK").PerformClick()
@@ -53,7 +53,7 @@ Public Class CommesseTest
 
     <Fact>
     Sub RicercaContenutaCercaIlTestoDigitato()
-        Dim f = Finestra(Configurazione(RicercaTipoEnum.PER_DESCRIZIONE))
+        Dim f = Finestra(Configurazione(RicercaTipoEnum.StringaContenuta))
         Digita(f, "to ")
         Assert.Equal({"Impianto elettrico", "Impianto fotovoltaico", "Rifacimento tetto"}, Colonna(Campo(Of DataGridView)(f, "gridRicerca"), "Descrizione"))
         Premi(f, Keys.D8, "*"c)
