@@ -168,7 +168,7 @@ Public Class Commesse
     ''' panel, grid, buttons and size, then the view is bound and sorted, and finally the form is
     ''' shown.
     ''' </summary>
-    Private Sub Dipendenti_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Commesse_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AddHandler cmbSort.SelectedIndexChanged, AddressOf cmbSort_SelectedIndexChanged
         AddHandler gridRicerca.Click, AddressOf gridRicerca_Click
         AddHandler gridRicerca.GotFocus, AddressOf gridRicerca_GotFocus
@@ -581,7 +581,7 @@ Public Class Commesse
     ''' </summary>
     Private Sub txtRicerca_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Escape Then
-            'Esci Dipendenteuse 
+            'Esci
             bAccettaChar = False
             btnAnnulla_Click(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Enter Then
