@@ -309,7 +309,7 @@ Public Class Commesse
         tlbBtnHelp.ToolTipText = tlbBtnHelp.ToolTipText & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
 
         With btnAnnulla
-            .Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(9)
+            .Text = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
             ' The vertical and horizontal gaps are scaled by the screen factors, like every other
             ' fixed size in this form.
             .Top = CInt(gridRicerca.Top + gridRicerca.Height + (5 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo))
@@ -318,7 +318,7 @@ Public Class Commesse
         Me.Controls.Add(btnAnnulla)
 
         With btnOK
-            .Text = ConfigurazioniSoftware.DescrizioniInLingua.Item(17)
+            .Text = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.OK)
             .Top = btnAnnulla.Top
             .Left = CInt(btnAnnulla.Left - .Width - (30.0 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo))
         End With
@@ -624,8 +624,9 @@ Public Class Commesse
                         Case Else
                             bRicerca = True
                             bAccettaChar = True
-                            ' KeyValue 219 appends an apostrophe to strRicerca.
-                            If e.KeyValue = 219 Then
+                            ' The Oem4 key, the apostrophe key of an Italian keyboard, appends an
+                            ' apostrophe to strRicerca.
+                            If e.KeyValue = Keys.Oem4 Then
                                 Me.strRicerca = Me.txtRicerca.Text & "'"
                             ElseIf (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) OrElse (e.KeyCode >= Keys.NumPad0 AndAlso e.KeyCode <= Keys.NumPad9) Then
                                 ' Top-row digits use their key code directly. Numpad digits are

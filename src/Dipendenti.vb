@@ -581,8 +581,9 @@ Public Class Dipendenti
                         Case Else
                             bRicerca = True
                             bAccettaChar = True
-                            ' Key value 219 appends an apostrophe to the search text.
-                            If e.KeyValue = 219 Then
+                            ' The Oem4 key, the apostrophe key of an Italian keyboard, appends an
+                            ' apostrophe to the search text.
+                            If e.KeyValue = System.Windows.Forms.Keys.Oem4 Then
                                 strRicerca = txtRicerca.Text & "'"
                             ElseIf ((e.KeyCode >= System.Windows.Forms.Keys.D0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.D9) OrElse (e.KeyCode >= System.Windows.Forms.Keys.NumPad0 AndAlso e.KeyCode <= System.Windows.Forms.Keys.NumPad9)) Then
                                 ' For digit keys the character comes from the key code, shifted

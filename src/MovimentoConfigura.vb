@@ -124,7 +124,7 @@ Public Class MovimentoConfigura
         ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
 
         With btnAnnulla
-            .Text = ConfigurazioniSoftware.DescrizioniInLingua(9)
+            .Text = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
             ' Cancel sits under the grid's right edge, and OK goes 30 scaled units to its left.
             .Top = gridRicerca.Top + gridRicerca.Height + 5 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
             .Left = gridRicerca.Left + gridRicerca.Width - .Width

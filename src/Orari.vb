@@ -202,7 +202,7 @@ Public Class Orari
         tlbBtnHelp.ToolTipText = tlbBtnHelp.ToolTipText & " (" & ConfigurazioniSoftware.Constants.Key.Help.ToString & ")"
         '
         With btnAnnulla
-            .Text = ConfigurazioniSoftware.DescrizioniInLingua(9)
+            .Text = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla)
             ' The buttons sit 5 scaled units below the grid, with Annulla right-aligned to the
             ' grid's right edge.
             .Top = gridRicerca.Top + gridRicerca.Height + 5 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
@@ -211,7 +211,7 @@ Public Class Orari
         Me.Controls.Add(Me.btnAnnulla)
         '
         With btnOK
-            .Text = ConfigurazioniSoftware.DescrizioniInLingua(17)
+            .Text = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.OK)
             .Top = btnAnnulla.Top
             ' OK sits to the left of Annulla with a 30-unit scaled gap.
             .Left = btnAnnulla.Left - .Width - 30 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
