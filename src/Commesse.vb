@@ -540,13 +540,13 @@ Public Class Commesse
         ' A suffix can only be " DESC" when the sort string is longer than its five characters.
         If dvRicerca.Sort.Length > 5 Then
             If Me.FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-                strSortingField = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+                strSortingField = dvRicerca.Sort.Substring(0, dvRicerca.Sort.Length - 5)
                 strSortingDirection = "DESC"
             Else
-                strSortingField = dvRicerca.Sort.ToString
+                strSortingField = dvRicerca.Sort
             End If
         Else
-            strSortingField = dvRicerca.Sort.ToString
+            strSortingField = dvRicerca.Sort
         End If
 
         ' Removes the surrounding square brackets that a sort on a column name may carry.
@@ -676,7 +676,7 @@ Public Class Commesse
                     ' Filters on the sort field with a contains match, bracketing wildcards and
                     ' brackets and doubling any apostrophes. For example, O'B* on Descrizione gives
                     ' Descrizione LIKE '%O''B[*]%'.
-                    Me.dvRicerca.RowFilter = Me.CampoRicerca.ToString & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
+                    Me.dvRicerca.RowFilter = Me.CampoRicerca & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
             End Select
         End If
     End Sub
@@ -708,9 +708,7 @@ Public Class Commesse
 
     Private Sub tlbStandard_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tlbStandard.ButtonClick
 
-        Dim strBtn As String = e.Button.Tag.ToString
-
-        Select Case strBtn
+        Select Case e.Button.Tag.ToString
             Case "NUOVO"
                 ' New closes the form with bSeleziona True and no row, which the caller can tell
                 ' apart from both a choice and a cancel.

@@ -509,13 +509,13 @@ Public Class Dipendenti
             ' characters) goes straight to the else branch.
             If dvRicerca.Sort.Length > 5 Then
                 If FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-                    campo = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+                    campo = dvRicerca.Sort.Substring(0, dvRicerca.Sort.Length - 5)
                     direzione = "DESC"
                 Else
-                    campo = dvRicerca.Sort.ToString
+                    campo = dvRicerca.Sort
                 End If
             Else
-                campo = dvRicerca.Sort.ToString()
+                campo = dvRicerca.Sort
             End If
             'tolgo le parentesi quadre (copiate dal control che ho inserito nella form, ne aggiunge alcune non necessarie) se presenti
             If campo.Substring(0, 1) = "[" Then campo = campo.Substring(1, campo.Length - 2)
@@ -637,7 +637,7 @@ Public Class Dipendenti
                     ' Bracketing wildcards and brackets and doubling apostrophes keeps the LIKE
                     ' literal valid; for example, D'A% gives Cognome LIKE '%D''A[%]%'. The sort does
                     ' not change, so ListChanged does not reset the text.
-                    dvRicerca.RowFilter = CampoRicerca.ToString & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
+                    dvRicerca.RowFilter = CampoRicerca & " LIKE '%" & System.Text.RegularExpressions.Regex.Replace(strRicerca, "[\[\]*%]", "[$0]").Replace("'", "''") & "%'"
 
             End Select
 
@@ -696,9 +696,7 @@ Public Class Dipendenti
     ''' no row, so the caller can tell a new entry from a pick.
     ''' </summary>
     Private Sub tlbStandard_ButtonClick(sender As Object, e As ToolBarButtonClickEventArgs)
-        Dim strTemp As String = e.Button.Tag.ToString
-
-        Select Case strTemp
+        Select Case e.Button.Tag.ToString
             Case "NUOVO"
                 RowDipendente = Nothing
                 bSeleziona = True
@@ -735,12 +733,12 @@ Public Class Dipendenti
             Select Case CType(cmbRicercaTipo.SelectedValue, RicercaTipoEnum)
                 Case RicercaTipoEnum.StringaIniziale
                     ' In prefix mode, the result is the view row at the last combo index.
-                    RowDipendente = CType(dvRicerca(oldRowSelected).Row, DataRow)
+                    RowDipendente = dvRicerca(oldRowSelected).Row
                 Case RicercaTipoEnum.StringaContenuta
                     'Il DataView viene filtrato per evitare che ci sia lo stesso codice cliente presente più di una volta nella griglia
                     dvRicerca.RowFilter = "Codice = " & gridRicerca_colCodice.Text
                     If dvRicerca.Count = 0 Then Exit Sub
-                    RowDipendente = CType(dvRicerca(0).Row, DataRow)
+                    RowDipendente = dvRicerca(0).Row
             End Select
             bSeleziona = True
             Me.Close()

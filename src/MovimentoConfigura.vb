@@ -78,7 +78,7 @@ Public Class MovimentoConfigura
         Visible = False
         With ConfigurazioniSoftware
             .DefinizioneObjStd(Me, "")
-            Text = .DescrizioniInLingua(37) & " " & "(" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
+            Text = .DescrizioniInLingua(37) & " (" & .DescrizioniInLingua(1) & " " & .Constants.Application.Versione & ")"
 
         End With
 
@@ -296,9 +296,9 @@ Public Class MovimentoConfigura
         ' A descending sort ends with " DESC", five characters, which are cut off. Brackets are
         ' then removed, so "[DataInizio] DESC" becomes "DataInizio".
         If FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-            strAppoggio = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+            strAppoggio = dvRicerca.Sort.Substring(0, dvRicerca.Sort.Length - 5)
         Else
-            strAppoggio = dvRicerca.Sort.ToString
+            strAppoggio = dvRicerca.Sort
         End If
 
         If strAppoggio.Substring(0, 1) = "[" Then
@@ -378,7 +378,7 @@ Public Class MovimentoConfigura
             ' FindString matches by prefix. When nothing matches, the last confirmed row stays
             ' selected.
             intPos = cmbRicerca.FindString(strRicerca)
-            If intPos = (-1) Then
+            If intPos = -1 Then
                 If oldRowSelected <> -1 AndAlso cmbRicerca.Items.Count > 0 Then cmbRicerca.SelectedIndex = oldRowSelected
             Else
                 cmbRicerca.SelectedIndex = intPos
@@ -398,11 +398,9 @@ Public Class MovimentoConfigura
     End Sub
 
     Private Sub cmbRicerca_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbRicerca.SelectedIndexChanged
-        Dim RowSelect As Integer
-
-        RowSelect = cmbRicerca.SelectedIndex
+        Dim RowSelect As Integer = cmbRicerca.SelectedIndex
         ' A selection of -1 is ignored, so oldRowSelected keeps the last real row for btnOK_Click.
-        If Not (RowSelect = -1) Then
+        If RowSelect <> -1 Then
             gridRicerca.Row = RowSelect
             oldRowSelected = RowSelect
         End If

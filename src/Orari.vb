@@ -249,7 +249,7 @@ Public Class Orari
         Me.Height = btnAnnulla.Top + btnAnnulla.Height + 35 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
         '
         If ConfigurazioniSoftware.CurrentOptions.FileSfondo.Length > 0 AndAlso _
-           FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.CurrentOptions.FileSfondo) = True Then
+           FunzioniFiles.File.TestaEsistenza(ConfigurazioniSoftware.CurrentOptions.FileSfondo) Then
             ' The background image is used only when the option path is non-empty and the file
             ' exists.
             Me.BackgroundImage = System.Drawing.Image.FromFile(ConfigurazioniSoftware.CurrentOptions.FileSfondo)
@@ -414,9 +414,9 @@ Public Class Orari
         ' Trace: "Descrizione DESC" becomes "Descrizione", and "[ColoreVisualizza]" becomes
         ' "ColoreVisualizza".
         If FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
-            Sort = dvRicerca.Sort.ToString.Substring(0, dvRicerca.Sort.ToString.Length - 5)
+            Sort = dvRicerca.Sort.Substring(0, dvRicerca.Sort.Length - 5)
         Else
-            Sort = dvRicerca.Sort.ToString
+            Sort = dvRicerca.Sort
         End If
         If Sort.Substring(0, 1) = "[" Then
             Sort = Sort.Substring(1, Sort.Length - 2)
