@@ -66,12 +66,8 @@ Public Class MovimentoConfigura
     End Property
 
     Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-#Disable Warning BC42016 ' Conversione da 'Function(_As Object, Object) Sub()' a 'EventHandler' tramite la conversione funzione-membro.
         AddHandler btnAnnulla.Click, AddressOf btnAnnulla_Click
-#Enable Warning BC42016 ' Conversione da 'Function(_As Object, Object) Sub()' a 'EventHandler' tramite la conversione funzione-membro.
-#Disable Warning BC42016 ' Conversione da 'Function(_As Object, Object) Sub()' a 'EventHandler' tramite la conversione funzione-membro.
         AddHandler btnOK.Click, AddressOf btnOK_Click
-#Enable Warning BC42016 ' Conversione da 'Function(_As Object, Object) Sub()' a 'EventHandler' tramite la conversione funzione-membro.
 
         ' The form stays hidden while controls are added and sized, and is shown again only after
         ' centering.

@@ -411,7 +411,7 @@ Public Class Orari
         If gridRicerca.DataSource Is Nothing Then Exit Sub
         '
         Dim Sort As String
-        ' Trace: "Descrizione DESC" becomes "Descrizione", and "[ColoreVisualizza]" becomes
+        ' For example, "Descrizione DESC" becomes "Descrizione", and "[ColoreVisualizza]" becomes
         ' "ColoreVisualizza".
         If FunzioniStringhe.Stringa_Destra(dvRicerca.Sort, 5).ToUpper = " DESC" Then
             Sort = dvRicerca.Sort.Substring(0, dvRicerca.Sort.Length - 5)
