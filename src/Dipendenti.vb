@@ -683,10 +683,10 @@ Public Class Dipendenti
         ' Only prefix mode moves the grid and records oldRowSelected; in contains mode the
         ' selection comes from the grid itself when OK is pressed.
         If CType(cmbRicercaTipo.SelectedValue, RicercaTipoEnum) <> RicercaTipoEnum.StringaContenuta Then
-            Dim nOldRow As Integer = cmbRicerca.SelectedIndex
-            If nOldRow <> -1 Then
-                gridRicerca.Row = nOldRow
-                oldRowSelected = nOldRow
+            Dim nRow As Integer = cmbRicerca.SelectedIndex
+            If nRow <> -1 Then
+                gridRicerca.Row = nRow
+                oldRowSelected = nRow
             End If
         End If
     End Sub
